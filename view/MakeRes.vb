@@ -12,7 +12,7 @@ Module MakeRes
     Sub Main(ByVal args As String())
         Dim pieces() As String = {"Masterhead.html", "BeforeSelect.html", "AfterSelect.html"}
         Dim sizes() As Integer = {273302, 575, 800}
-        Dim data(273302 + 575 + 800 - 1) As Byte
+        Dim data(sizes.Sum() - 1) As Byte
         Dim offset As Integer = 0
         For i As Integer = 0 To 2
             Dim piece() As Byte = File.ReadAllBytes(Path.Combine(args(0), pieces(i)))
