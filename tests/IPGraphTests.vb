@@ -5,6 +5,7 @@
 ''' </summary>
 Public Class IPGraphTests
     Private Const Site As String = "http://127.0.0.1:8080"
+    Private Const NoData As String = "{""paramData"":{}}"
     Private Const Yearly As String = "{""paramData"":{""opdate"":""Y""}}"
     Private Const NoParams As String = "{""Type"":"""",""CostCnt"":""""}"
     Private Shared ReadOnly Today As Date = Date.Today
@@ -71,9 +72,9 @@ Public Class IPGraphTests
         Dim client = SignIn(NewHospital(10, (#3/1/2023#, #3/4/2023#), (#12/30/2023#, #1/2/2024#), (#5/1/2024#, Nothing)))
         Assert.Contains("<categories><category label='2023' /><category label='2024' /></categories>" &
             "<dataset seriesname='Admitted'  color='91C728' showvalues='1'><set value='2' /><set value='1' /></dataset>" &
-            "<dataset seriesname='Discharged' color='AFD8F8' showvalues='1'><set value='1' /><set value='1' /> </dataset>", Chart(client, "Patientcount", "{""paramData"":{}}"))
+            "<dataset seriesname='Discharged' color='AFD8F8' showvalues='1'><set value='1' /><set value='1' /> </dataset>", Chart(client, "Patientcount", NoData))
 
-        Assert.Equal("", Chart(SignIn(NewHospital(10)), "Patientcount", "{""paramData"":{}}"))
+        Assert.Equal("", Chart(SignIn(NewHospital(10)), "Patientcount", NoData))
     End Sub
 
     <Fact>
@@ -108,7 +109,7 @@ Public Class IPGraphTests
 
         ' The busy hospital's discharges count neither in the quiet one's years nor in its period,
         ' where no discharges give an average of 0.
-        Assert.Contains("<dataset seriesname='Discharged' color='AFD8F8' showvalues='1'><set value='0' /> </dataset>", Chart(quiet, "Patientcount", "{""paramData"":{}}"))
+        Assert.Contains("<dataset seriesname='Discharged' color='AFD8F8' showvalues='1'><set value='0' /> </dataset>", Chart(quiet, "Patientcount", NoData))
         Assert.Contains("caption='Average Length of Stay : 0,    Bed Occupancy Rate-0%'", Chart(quiet, "Bedoccupancychart", Yearly))
 
         ' An empty period counts from the earliest date: 12 days over 2 discharges, 2 admissions.
