@@ -146,13 +146,11 @@ Public Class IP_IPGraph
         ' gives 3.00.
         BOR = Math.Round(CDec(ALOS / discount), 2)
 
-        ' Convert.ToInt32 rounds the stay to the nearest whole day, with halves going to the even
-        ' number (2.5 gives 2, 3.5 gives 4). For example, 50 admissions at 3 days gives 150
-        ' patient-days.
-        admitcount = Math.Round(CDec(Convert.ToInt32(IIf(dBBOR.Rows(0)("ADMITTEDCOUNT").ToString = "", 0, dBBOR.Rows(0)("ADMITTEDCOUNT").ToString)) * Convert.ToInt32(BOR)), 2)
+        ' For example, 50 admissions at 3 days gives 150 patient-days.
+        admitcount = Math.Round(CDec(Convert.ToInt32(IIf(dBBOR.Rows(0)("ADMITTEDCOUNT").ToString = "", 0, dBBOR.Rows(0)("ADMITTEDCOUNT").ToString)) * BOR), 2)
 
-        ' Bed-days always use 30 days, whatever period was chosen, e.g. 10 beds give 300.
-        bedumber = Math.Round(CDec(Convert.ToInt32(IIf(dBBOR.Rows(0)("TOTBED").ToString = "", 0, dBBOR.Rows(0)("TOTBED").ToString)) * Convert.ToInt32(30)), 2)
+        ' Bed-days cover the days of the chosen period, e.g. 10 beds over a 30-day month give 300.
+        bedumber = Math.Round(CDec(Convert.ToInt32(IIf(dBBOR.Rows(0)("TOTBED").ToString = "", 0, dBBOR.Rows(0)("TOTBED").ToString)) * (todate - fromdate).TotalDays), 2)
 
 
         ' VB "/" divides in floating point, so nothing is truncated. For example, 150 / 300 * 100

@@ -80,12 +80,12 @@ Public Class IPGraphTests
     <Fact>
     Public Sub Bedoccupancychart_GivesAverageStayAndOccupancyForThePeriod()
         Dim client = SignIn(NewHospital(10, (Today.AddDays(-20), Today.AddDays(-10)), (Today.AddDays(-5), Today.AddDays(-2)), (Today.AddDays(-400), Today.AddDays(-390))))
-        ' Year: 13 days over 2 discharges; 2 admissions at 6 days (6.5 rounded to even) over 10 beds at 30 days.
+        ' Year: 13 days over 2 discharges; 2 admissions at 6.5 days over 10 beds at 365 days.
         Dim xml = Chart(client, "Bedoccupancychart", Yearly)
-        Assert.Contains("<chart caption='Average Length of Stay : 6.5,    Bed Occupancy Rate-4%'", xml)
-        Assert.Contains("<dial value='4' ", xml)
-        ' Week: the discharge 10 days ago is left out.
-        Assert.Contains("caption='Average Length of Stay : 3,    Bed Occupancy Rate-1%'", Chart(client, "Bedoccupancychart", "{""paramData"":{""opdate"":""W""}}"))
+        Assert.Contains("<chart caption='Average Length of Stay : 6.5,    Bed Occupancy Rate-0.36%'", xml)
+        Assert.Contains("<dial value='0.36' ", xml)
+        ' Week: the discharge 10 days ago is left out; 1 admission at 3 days over 10 beds at 7 days.
+        Assert.Contains("caption='Average Length of Stay : 3,    Bed Occupancy Rate-4.29%'", Chart(client, "Bedoccupancychart", "{""paramData"":{""opdate"":""W""}}"))
     End Sub
 
     <Fact>
@@ -112,7 +112,8 @@ Public Class IPGraphTests
         Assert.Contains("<dataset seriesname='Discharged' color='AFD8F8' showvalues='1'><set value='0' /> </dataset>", Chart(quiet, "Patientcount", NoData))
         Assert.Contains("caption='Average Length of Stay : 0,    Bed Occupancy Rate-0%'", Chart(quiet, "Bedoccupancychart", Yearly))
 
-        ' An empty period counts from the earliest date: 12 days over 2 discharges, 2 admissions.
-        Assert.Contains("caption='Average Length of Stay : 6,    Bed Occupancy Rate-4%'", Chart(busy, "Bedoccupancychart", "{""paramData"":{""opdate"":""""}}"))
+        ' An empty period counts from the earliest date: 12 days over 2 discharges, 2 admissions,
+        ' and bed-days over all the days since then.
+        Assert.Contains("caption='Average Length of Stay : 6,    Bed Occupancy Rate-0%'", Chart(busy, "Bedoccupancychart", "{""paramData"":{""opdate"":""""}}"))
     End Sub
 End Class
