@@ -75,8 +75,7 @@ Public Class IP_IPGraph
             strBuildersXML.Append(" </dataset>")
             strBuildersXML.Append("</graph>")
         End If
-        Dim relativeFile As String = strBuildersXML.ToString
-        strXMLAdmission = relativeFile
+        strXMLAdmission = strBuildersXML.ToString
 
         Return strXMLAdmission
     End Function
@@ -85,10 +84,8 @@ Public Class IP_IPGraph
     <System.Web.Services.WebMethod()> _
     Public Shared Function Bedoccupancychart(ByVal paramData As Dictionary(Of String, String)) As String
         Dim objIPDashboardBLL As New IPDashboardBLL
-        Dim dBALOS As New DataTable
         Dim dBBOR As New DataTable
         Dim strBuildersXML As New StringBuilder
-        Dim objGenFunc As New GenFunction
         Dim strXMLBOR As String
         Dim BOR As Decimal
         Dim ALOS As Decimal
@@ -169,8 +166,7 @@ Public Class IP_IPGraph
         strBuildersXML.Append("</dials>")
         strBuildersXML.Append("</chart>")
 
-        Dim relativeFile As String = strBuildersXML.ToString
-        strXMLBOR = relativeFile
+        strXMLBOR = strBuildersXML.ToString
 
         Return strXMLBOR
     End Function
@@ -199,8 +195,7 @@ Public Class IP_IPGraph
             Next
             strBuildersXML.Append("</graph>")
         End If
-        Dim relativeFile As String = strBuildersXML.ToString
-        strXMLALOS = relativeFile
+        strXMLALOS = strBuildersXML.ToString
 
         Return strXMLALOS
     End Function
@@ -225,8 +220,7 @@ Public Class IP_IPGraph
             Next
             strBuildersXML.Append("</graph>")
         End If
-        Dim relativeFile As String = strBuildersXML.ToString
-        strXMLBTR = relativeFile
+        strXMLBTR = strBuildersXML.ToString
 
         Return strXMLBTR
     End Function
