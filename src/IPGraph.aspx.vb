@@ -87,15 +87,15 @@ Public Class IP_IPGraph
         Dim dBBOR As New DataTable
         Dim strBuildersXML As New StringBuilder
         Dim strXMLBOR As String
-        Dim BOR As Decimal
         Dim ALOS As Decimal
-        Dim bedumber As Decimal
+        Dim LOS As Decimal
+        Dim bedDays As Decimal
         Dim ward As String = ""
         Dim opdate As DateTime
         Dim fromdate As Date
-        Dim discount As Decimal
+        Dim dischargeCount As Decimal
         Dim todate As Date
-        Dim admitcount As Decimal
+        Dim patientDays As Decimal
 
         ' Throws KeyNotFoundException when paramData has no "opdate" key. Codes match the period
         ' list values W, M and Y. An empty or unknown code leaves fromdate at its default of 1
@@ -127,35 +127,35 @@ Public Class IP_IPGraph
         dBBOR = objIPDashboardBLL.GetBOR(Current.Session("HoCode"), fromdate, todate)
 
         If (dBBOR.Rows(0)("LOS").ToString) = "" Then
-            ALOS = 0
+            LOS = 0
         Else
-            ALOS = CDec(Convert.ToDouble(dBBOR.Rows(0)("LOS").ToString))
+            LOS = CDec(Convert.ToDouble(dBBOR.Rows(0)("LOS").ToString))
         End If
 
         ' An empty discharge count becomes 1 so the division below always has a divisor.
         If dBBOR.Rows(0)("DISCHARGECOUNT").ToString = "" Then
-            discount = 1
+            dischargeCount = 1
         Else
-            discount = CDec(Convert.ToDouble(dBBOR.Rows(0)("DISCHARGECOUNT").ToString))
+            dischargeCount = CDec(Convert.ToDouble(dBBOR.Rows(0)("DISCHARGECOUNT").ToString))
         End If
 
         ' This is the average length of stay shown in the caption, e.g. LOS 120 over 40 discharges
         ' gives 3.00.
-        BOR = Math.Round(CDec(ALOS / discount), 2)
+        ALOS = Math.Round(CDec(LOS / dischargeCount), 2)
 
         ' For example, 50 admissions at 3 days gives 150 patient-days.
-        admitcount = Math.Round(CDec(Convert.ToInt32(IIf(dBBOR.Rows(0)("ADMITTEDCOUNT").ToString = "", 0, dBBOR.Rows(0)("ADMITTEDCOUNT").ToString)) * BOR), 2)
+        patientDays = Math.Round(CDec(Convert.ToInt32(IIf(dBBOR.Rows(0)("ADMITTEDCOUNT").ToString = "", 0, dBBOR.Rows(0)("ADMITTEDCOUNT").ToString)) * ALOS), 2)
 
         ' Bed-days cover the days of the chosen period, e.g. 10 beds over a 30-day month give 300.
-        bedumber = Math.Round(CDec(Convert.ToInt32(IIf(dBBOR.Rows(0)("TOTBED").ToString = "", 0, dBBOR.Rows(0)("TOTBED").ToString)) * (todate - fromdate).TotalDays), 2)
+        bedDays = Math.Round(CDec(Convert.ToInt32(IIf(dBBOR.Rows(0)("TOTBED").ToString = "", 0, dBBOR.Rows(0)("TOTBED").ToString)) * (todate - fromdate).TotalDays), 2)
 
 
         ' VB "/" divides in floating point, so nothing is truncated. For example, 150 / 300 * 100
         ' gives 50.00. Zero bed-days fall back to 1. The result can go above 100 while the gauge
         ' stops at 100.
-        Dim PER As Decimal = Math.Round(CInt(admitcount) / Convert.ToInt32(IIf(bedumber = 0, 1, bedumber)) * 100, 2)
+        Dim PER As Decimal = Math.Round(CInt(patientDays) / Convert.ToInt32(IIf(bedDays = 0, 1, bedDays)) * 100, 2)
 
-        strBuildersXML.Append("<chart caption='Average Length of Stay : " + BOR.ToString() + ",    Bed Occupancy Rate-" + PER.ToString() + "%'  lowerlimit='0' showValue='1' upperlimit='100' valuebelowpivot='1' lowerlimitdisplay='Low' upperlimitdisplay='High' numbersuffix='%' theme='fint'>")
+        strBuildersXML.Append("<chart caption='Average Length of Stay : " + ALOS.ToString() + ",    Bed Occupancy Rate-" + PER.ToString() + "%'  lowerlimit='0' showValue='1' upperlimit='100' valuebelowpivot='1' lowerlimitdisplay='Low' upperlimitdisplay='High' numbersuffix='%' theme='fint'>")
         strBuildersXML.Append("<colorrange>")
         strBuildersXML.Append("<color minvalue='0' maxvalue='30' code='6baa01' />")
         strBuildersXML.Append("<color minvalue='30' maxvalue='70' code='f8bd19'/>")
