@@ -141,10 +141,10 @@ Public Class IP_IPGraph
 
         ' This is the average length of stay shown in the caption, e.g. LOS 120 over 40 discharges
         ' gives 3.00.
-        ALOS = Math.Round(CDec(LOS / dischargeCount), 2)
+        ALOS = Math.Round(LOS / dischargeCount, 2)
 
         ' For example, 50 admissions at 3 days gives 150 patient-days.
-        patientDays = Math.Round(CDec(Convert.ToInt32(IIf(dBBOR.Rows(0)("ADMITTEDCOUNT").ToString = "", 0, dBBOR.Rows(0)("ADMITTEDCOUNT").ToString)) * ALOS), 2)
+        patientDays = Math.Round(Convert.ToInt32(IIf(dBBOR.Rows(0)("ADMITTEDCOUNT").ToString = "", 0, dBBOR.Rows(0)("ADMITTEDCOUNT").ToString)) * ALOS, 2)
 
         ' Bed-days cover the days of the chosen period, e.g. 10 beds over a 30-day month give 300.
         bedDays = Math.Round(CDec(Convert.ToInt32(IIf(dBBOR.Rows(0)("TOTBED").ToString = "", 0, dBBOR.Rows(0)("TOTBED").ToString)) * (todate - fromdate).TotalDays), 2)
@@ -189,7 +189,7 @@ Public Class IP_IPGraph
                 If Convert.ToInt32(drRow("DISCHARGECOUNT").ToString) <> 0 Then
                     ' For example, LOS 7 over 2 discharges gives 3.5, not 3, because "/" returns
                     ' Double.
-                    ALOS = CDec(Math.Round(CDbl(Convert.ToInt32(drRow("LOS").ToString.Trim) / Convert.ToInt32(drRow("DISCHARGECOUNT").ToString.Trim)), 2))
+                    ALOS = CDec(Math.Round(Convert.ToInt32(drRow("LOS").ToString.Trim) / Convert.ToInt32(drRow("DISCHARGECOUNT").ToString.Trim), 2))
                     strBuildersXML.Append("<set name='" + drRow("adate").ToString().Trim() + "'  value='" & ALOS & "' toolText='" & drRow("adate").ToString().Trim() & "' showName='0' />")
                 End If
             Next
@@ -215,7 +215,7 @@ Public Class IP_IPGraph
             strBuildersXML.Append("<graph xAxisName='Year' yAxisName='Bed TurnOver Ratio' thousandSeparatorPosition='4' pieSliceDepth='30' formatNumber='0' formatNumberScale='0'  sFormatNumber='0'  sFormatNumberScale='0' >")
             For Each drRow As DataRow In dt.Rows
                 ' For example, 45 admissions over 30 beds gives a ratio of 1.50.
-                BTR = CDec(Math.Round(CDbl(Convert.ToInt32(drRow("admittedcount").ToString.Trim) / Convert.ToInt32(ds.Rows(0)("totbed"))), 2))
+                BTR = CDec(Math.Round(Convert.ToInt32(drRow("admittedcount").ToString.Trim) / Convert.ToInt32(ds.Rows(0)("totbed")), 2))
                 strBuildersXML.Append("<set name='" + drRow("adate").ToString().Trim() + "'  value='" & BTR & "' toolText='" & drRow("adate").ToString().Trim() & "' showName='0' />")
             Next
             strBuildersXML.Append("</graph>")
