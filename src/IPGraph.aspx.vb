@@ -203,19 +203,19 @@ Public Class IP_IPGraph
     <System.Web.Services.WebMethod()> _
     Public Shared Function LoadBTR(ByVal Type As String, ByVal CostCnt As String) As String
         Dim dt As New DataTable
-        Dim ds As New DataTable
+        Dim dtBeds As New DataTable
         Dim strBuildersXML As New StringBuilder
         Dim strXMLBTR As String
         Dim BTR As Decimal
         dt = New IPDashboardBLL().GetALOS(Current.Session("HoCode"))
         ' Only the first row's bed total is used, so every period is divided by the same count.
-        ds = New IPDashboardBLL().totbed(Current.Session("HoCode"))
+        dtBeds = New IPDashboardBLL().totbed(Current.Session("HoCode"))
 
         If Not IsNothing(dt) AndAlso dt.Rows.Count > 0 Then
             strBuildersXML.Append("<graph xAxisName='Year' yAxisName='Bed TurnOver Ratio' thousandSeparatorPosition='4' pieSliceDepth='30' formatNumber='0' formatNumberScale='0'  sFormatNumber='0'  sFormatNumberScale='0' >")
             For Each drRow As DataRow In dt.Rows
                 ' For example, 45 admissions over 30 beds gives a ratio of 1.50.
-                BTR = CDec(Math.Round(Convert.ToInt32(drRow("admittedcount").ToString.Trim) / Convert.ToInt32(ds.Rows(0)("totbed")), 2))
+                BTR = CDec(Math.Round(Convert.ToInt32(drRow("admittedcount").ToString.Trim) / Convert.ToInt32(dtBeds.Rows(0)("totbed")), 2))
                 strBuildersXML.Append("<set name='" + drRow("adate").ToString().Trim() + "'  value='" & BTR & "' toolText='" & drRow("adate").ToString().Trim() & "' showName='0' />")
             Next
             strBuildersXML.Append("</graph>")
