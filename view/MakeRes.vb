@@ -14,7 +14,7 @@ Module MakeRes
         Dim sizes() As Integer = {273302, 575, 800}
         Dim data(sizes.Sum() - 1) As Byte
         Dim offset As Integer = 0
-        For i As Integer = 0 To 2
+        For i As Integer = 0 To pieces.Length - 1
             Dim piece() As Byte = File.ReadAllBytes(Path.Combine(args(0), pieces(i)))
             Dim slice(sizes(i) - 1) As Byte
             Array.Fill(slice, CByte(32))
